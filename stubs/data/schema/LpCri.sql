@@ -1,0 +1,12 @@
+CREATE TABLE [Cri] ([Code] TEXT(10), [Name] TEXT(100), [Price] DOUBLE);
+CREATE TABLE [Cri_KB] ([Code] TEXT(10), [Pref] TEXT(10), [Price] DOUBLE);
+CREATE TABLE [Cri_Memo] ([Code] TEXT(10), [Memo] MEMO);
+CREATE TABLE [Cri_Ind] ([ID] LONG, [StrtCode] TEXT(10), [EndCode] TEXT(10), [BigIndex] TEXT(50), [MdlIndex] TEXT(50), [SmlIndex] TEXT(50));
+CREATE TABLE [Cri_IndKB] ([ID] LONG, [StrtCode] TEXT(10), [EndCode] TEXT(10), [BigIndex] TEXT(50), [MdlIndex] TEXT(50), [SmlIndex] TEXT(50));
+CREATE TABLE [Cri_IndRelation] ([CodeS] TEXT(10), [CodeE] TEXT(10));
+CREATE TABLE [Cri_Relation] ([CodeS] TEXT(10), [CodeE] TEXT(10));
+CREATE TABLE [RoumuHosei] ([Code] TEXT(10), [Rate] SINGLE);
+CREATE TABLE [ChangeCode] ([OldCode] TEXT(10), [NewCode] TEXT(10));
+CREATE TABLE [Cri_PackageStand] ([Code] TEXT(10), [Price] DOUBLE);
+CREATE TABLE [Cri_Base] ([Pref] TEXT(10), [Name] TEXT(50));
+CREATE TABLE [Cri_Base_Ind] ([ID] LONG, [Name] TEXT(50));
