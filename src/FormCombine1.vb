@@ -14,9 +14,8 @@ Public Class FormCombine1
             vsDir = System.IO.Directory.GetDirectories(gsAppPath & "File\")
             For iCnt = 0 To vsDir.GetUpperBound(0)
                 If ThatsNull(vsDir(iCnt)).Length > 0 AndAlso vsDir(iCnt).IndexOf("\") > -1 Then
-                    Dim iLast As Integer = vsDir(iCnt).LastIndexOf("\")
                     ' Keeps only the last path segment, so "C:\App\File\Set1" lists as "Set1".
-                    gridUsedName.AddItem(vsDir(iCnt).Substring(iLast + 1, vsDir(iCnt).Length - iLast - 1))
+                    gridUsedName.AddItem(GetFileName(vsDir(iCnt)))
                 End If
             Next
         Catch ex As Exception
@@ -36,14 +35,14 @@ Public Class FormCombine1
             MsgBox("歩掛・経費データの名称に文字を入力してください。", MsgBoxStyle.OkOnly, "確認メッセージ")
             Exit Sub
         End If
+        ' The name is converted first, so the check compares the name that the folder will have.
+        txtName.Text = GetZenkakuFileName(ThatsNull(txtName.Text))
         For iCnt As Integer = 0 To gridUsedName.Rows.Count - 1
             If txtName.Text = ThatsNull(gridUsedName.Item(iCnt, 0)) Then
                 MsgBox("その名称はすでに使用されています。" & vbNewLine & "歩掛・経費データの名称を変更してください。", MsgBoxStyle.OkOnly, "確認メッセージ")
                 Exit Sub
             End If
         Next
-        ' This runs after the duplicate check, so that check compares the text as typed.
-        txtName.Text = GetZenkakuFileName(ThatsNull(txtName.Text))
 
         frmCombine2.Show()
         Visible = False

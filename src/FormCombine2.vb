@@ -83,13 +83,12 @@ Private Sub FormCombine2_Load(ByVal sender As Object, ByVal e As System.EventArg
     cboStandard.Items.Clear()
     Try
         ' Each subfolder of File\ is a candidate dataset, named by the text after its last
-        ' backslash. If the folder cannot be read, the combo stays empty.
+        ' "\" or "/". If the folder cannot be read, the combo stays empty.
         strDirs = System.IO.Directory.GetDirectories(gsAppPath & "File\")
         For n = 0 To strDirs.GetUpperBound(0)
             If ThatsNull(strDirs(n)).Length() > 0 Then
                 If strDirs(n).IndexOf("\") > -1 Then
-                    i = strDirs(n).LastIndexOf("\")
-                    strAppName = strDirs(n).Substring(i + 1, strDirs(n).Length() - i - 1)
+                    strAppName = GetFileName(strDirs(n))
                     cboStandard.Items.Add(strAppName)
                     msComboList = msComboList & "|" & strAppName
                 End If
