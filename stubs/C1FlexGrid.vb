@@ -3,7 +3,6 @@
 ' rows and columns with their merged ranges and styles, raises OwnerDrawCell for each cell while
 ' DrawMode is OwnerDraw, moves its current cell by click or arrow keys, and edits a cell whose column
 ' has a ComboList through a drop-down of those items. It does not scroll.
-Imports System.ComponentModel
 
 Namespace Global.C1.Win.C1FlexGrid
 

@@ -3,9 +3,6 @@
 ' ClassHandleDatabase and ClassHandleDao call are here. A linked table is kept as a table of the
 ' target file holding the source table's columns and rows, so every connection to the target sees
 ' it, and a Recordset reads all its rows at once.
-Imports System.Runtime.InteropServices
-Imports System.Text.RegularExpressions
-Imports Mono.Data.Sqlite
 
 Namespace Global.DAO
 
