@@ -54,7 +54,7 @@ Friend Module Wizard
 
     ''' <summary>
     ''' Runs the action, answering the message boxes that it shows with the buttons given, in turn
-    ''' ("Yes", "No", "OK"), and returns their texts.
+    ''' ("Yes", "No", "OK"), and returns their texts. A box past the last answer is closed.
     ''' </summary>
     Friend Function Answering(ByVal sButtons() As String, ByVal action As Action) As List(Of String)
         Dim sTexts As New List(Of String)
@@ -67,7 +67,11 @@ Friend Module Wizard
                         If objForm.Visible AndAlso objForm.GetType() Is objTextField.DeclaringType AndAlso objForm.Tag Is Nothing Then
                             objForm.Tag = "answered"
                             sTexts.Add(objTextField.GetValue(objForm))
-                            objForm.Controls.OfType(Of Button)().First(Function(b) b.Text = sButtons(sTexts.Count - 1)).PerformClick()
+                            If sTexts.Count > sButtons.Length Then
+                                objForm.Close()
+                            Else
+                                objForm.Controls.OfType(Of Button)().First(Function(b) b.Text = sButtons(sTexts.Count - 1)).PerformClick()
+                            End If
                         End If
                     Next
                 End Sub
