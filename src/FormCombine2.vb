@@ -10,7 +10,7 @@ Public Class FormCombine2
 Private Sub FormCombine2_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
     Dim argcrRange As C1.Win.C1FlexGrid.CellRange
     Dim strDirs() As String
-    Dim i As Integer, n As Integer
+    Dim n As Integer
     Dim strAppName As String
     Dim objErr As System.Exception
     Dim iRow As Integer

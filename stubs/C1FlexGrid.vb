@@ -197,7 +197,7 @@ Namespace Global.C1.Win.C1FlexGrid
             Return iTops
         End Function
 
-        ' The right edge of visible column c, or of the extended last column.
+        ' Where the shown column or row after i starts: the far edge of i.
         Private Shared Function NextEdge(ByVal iEdges() As Integer?, ByVal i As Integer) As Integer
             For j As Integer = i + 1 To iEdges.Length - 1
                 If iEdges(j).HasValue Then Return iEdges(j).Value
