@@ -324,36 +324,47 @@ Namespace Global.C1.Win.C1FlexGrid
 
     End Class
 
-    Public Class RowCollection
+    ' The rows or columns of a grid, as many as Count.
+    Public Class GridItems(Of T)
         Private ReadOnly mGrid As C1FlexGrid
-        Private ReadOnly mRows As New List(Of Row)
+        Private ReadOnly mNewItem As Func(Of T)
+        Private ReadOnly mItems As New List(Of T)
+
+        Friend Sub New(ByVal grid As C1FlexGrid, ByVal newItem As Func(Of T))
+            mGrid = grid
+            mNewItem = newItem
+        End Sub
+
+        Public Property Count As Integer
+            Get
+                Return mItems.Count
+            End Get
+            Set(ByVal value As Integer)
+                While mItems.Count < value
+                    mItems.Add(mNewItem())
+                End While
+                mItems.RemoveRange(value, mItems.Count - value)
+                mGrid.Invalidate()
+            End Set
+        End Property
+
+        Default Public ReadOnly Property Item(ByVal index As Integer) As T
+            Get
+                Return mItems(index)
+            End Get
+        End Property
+    End Class
+
+    Public Class RowCollection
+        Inherits GridItems(Of Row)
 
         Friend Sub New(ByVal grid As C1FlexGrid)
-            mGrid = grid
+            MyBase.New(grid, Function() New Row)
         End Sub
 
         ' Rows 0 to Fixed - 1 are the header rows.
         Public Property Fixed As Integer = 1
         Public Property DefaultSize As Integer = 18
-
-        Public Property Count As Integer
-            Get
-                Return mRows.Count
-            End Get
-            Set(ByVal value As Integer)
-                While mRows.Count < value
-                    mRows.Add(New Row)
-                End While
-                mRows.RemoveRange(value, mRows.Count - value)
-                mGrid.Invalidate()
-            End Set
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal index As Integer) As Row
-            Get
-                Return mRows(index)
-            End Get
-        End Property
     End Class
 
     Public Class Row
@@ -365,40 +376,20 @@ Namespace Global.C1.Win.C1FlexGrid
     End Class
 
     Public Class ColumnCollection
-        Private ReadOnly mGrid As C1FlexGrid
-        Private ReadOnly mCols As New List(Of Column)
+        Inherits GridItems(Of Column)
 
         Friend Sub New(ByVal grid As C1FlexGrid)
-            mGrid = grid
+            MyBase.New(grid, Function() New Column(grid))
         End Sub
 
         Friend Property DefaultSize As Integer = 90
-
-        Public Property Count As Integer
-            Get
-                Return mCols.Count
-            End Get
-            Set(ByVal value As Integer)
-                While mCols.Count < value
-                    mCols.Add(New Column(Me))
-                End While
-                mCols.RemoveRange(value, mCols.Count - value)
-                mGrid.Invalidate()
-            End Set
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal index As Integer) As Column
-            Get
-                Return mCols(index)
-            End Get
-        End Property
     End Class
 
     Public Class Column
-        Private ReadOnly mCols As ColumnCollection
+        Private ReadOnly mGrid As C1FlexGrid
 
-        Friend Sub New(ByVal cols As ColumnCollection)
-            mCols = cols
+        Friend Sub New(ByVal grid As C1FlexGrid)
+            mGrid = grid
         End Sub
 
         Public Property TextAlign As TextAlignEnum?
@@ -410,7 +401,7 @@ Namespace Global.C1.Win.C1FlexGrid
 
         Friend ReadOnly Property WidthDisplay As Integer
             Get
-                Return If(Width < 0, mCols.DefaultSize, Width)
+                Return If(Width < 0, mGrid.Cols.DefaultSize, Width)
             End Get
         End Property
     End Class
