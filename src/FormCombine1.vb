@@ -35,10 +35,11 @@ Public Class FormCombine1
             MsgBox("歩掛・経費データの名称に文字を入力してください。", MsgBoxStyle.OkOnly, "確認メッセージ")
             Exit Sub
         End If
-        ' The name is converted first, so the check compares the name that the folder will have.
+        ' The name is converted first, so the check compares the name that the folder will have, and
+        ' case is ignored there as it is in folder names.
         txtName.Text = GetZenkakuFileName(ThatsNull(txtName.Text))
         For iCnt As Integer = 0 To gridUsedName.Rows.Count - 1
-            If txtName.Text = ThatsNull(gridUsedName.Item(iCnt, 0)) Then
+            If String.Equals(txtName.Text, ThatsNull(gridUsedName.Item(iCnt, 0)), StringComparison.OrdinalIgnoreCase) Then
                 MsgBox("その名称はすでに使用されています。" & vbNewLine & "歩掛・経費データの名称を変更してください。", MsgBoxStyle.OkOnly, "確認メッセージ")
                 Exit Sub
             End If

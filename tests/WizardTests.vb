@@ -30,7 +30,7 @@ Public Class WizardTests
         MakeSets("SetA", "A＊")
         StartWizard()
 
-        For Each sName As String In {"", "SetA", "A*"}
+        For Each sName As String In {"", "SetA", "seta", "A*"}
             frmCombine1.txtName.Text = sName
             Dim sMessages = Answering({"OK"}, AddressOf frmCombine1.cmdNext.PerformClick)
             Assert.StartsWith(If(sName = "", "歩掛・経費データの名称に文字を入力してください。", UsedNameMessage), Assert.Single(sMessages))
