@@ -181,8 +181,8 @@ Public Class FormCombine3
         For j = 0 To ds.GetUpperBound(0)
             If ds(j) = "." Or ds(j) = ".." Then
             Else
-                If Not System.IO.Directory.Exists(sSakiFileFullDir & ds(j)) Then
-                    System.IO.File.Delete(sSakiFileFullDir & ds(j))
+                If Not System.IO.Directory.Exists(ds(j)) Then
+                    System.IO.File.Delete(ds(j))
                 End If
             End If
         Next

@@ -263,8 +263,8 @@ Module mdlProc
         If sFiles IsNot Nothing Then
             For ii = 0 To sFiles.GetUpperBound(0)
                 If sFiles(ii) <> "." And sFiles(ii) <> ".." Then
-                    If Not Directory.Exists(sSakiFileFullDir & sFiles(ii)) Then
-                        File.Delete(sSakiFileFullDir & sFiles(ii))
+                    If Not Directory.Exists(sFiles(ii)) Then
+                        File.Delete(sFiles(ii))
                     End If
                 End If
             Next
@@ -820,16 +820,16 @@ L0:
         ' sKey は データの項目と一致している事が前提となっている
         Dim sKeys() As String = Split(sKey, ",")
         For ii = 0 To UBound(sKeys) Step 1
-            zz = InStr(sWhere, sKeys(ii))
+            zz = InStr(sIW, sKeys(ii))
             While zz > 0
-                Select Case Mid(sWhere, zz - 1, 1)
+                Select Case Mid(sIW, zz - 1, 1)
                     Case "."
                     Case "!"
                     Case Else
                         sIW = Left(sIW, zz - 1) & sTable & "." & Right(sIW, Len(sIW) - zz + 1)
-                        zz = zz + Len(sTable & ".") + 1
+                        zz = zz + Len(sTable & ".")
                 End Select
-                zz = InStr(zz, sIW, sKeys(ii))
+                zz = InStr(zz + 1, sIW, sKeys(ii))
             End While
         Next ii
         Return sIW
@@ -1137,10 +1137,10 @@ L0:
         Dim sFolderss() As [String] = System.IO.Directory.GetDirectories(sCheckPath)
         For Each sFolder In sFolderss
             If sFolder <> "." And sFolder <> ".." Then
-                If System.IO.Directory.Exists(sCheckPath + sFolder + sFolder) Then
+                If System.IO.Directory.Exists(sFolder) Then
                     i = i + 1
                     ReDim Preserve sFolders(i)
-                    sFolders(i) = sFolder
+                    sFolders(i) = GetFileName(sFolder)
                 End If
             End If
         Next

@@ -104,16 +104,39 @@ Public Class CopyRulesTests
         Assert.Equal("a／／b￥c：＊？ ＜＞｜！％＃’", GetZenkakuFileName("a//b\c:*?""<>|!%#'"))
     End Sub
 
+    <Theory>
+    <InlineData("WHERE Code='A' AND Sub='B'", "Code,Sub", "WHERE L.Code='A' AND L.Sub='B'")>
+    <InlineData("WHERE T.Code='A' OR Code='B'", "Code", "WHERE T.Code='A' OR L.Code='B'")>
+    Public Sub MS_WhereNormalizeQualifiesEachBareKeyOnce(ByVal sWhere As String, ByVal sKey As String, ByVal sExpected As String)
+        Assert.Equal(sExpected, MS_WhereNormalize(sWhere, "L", sKey))
+    End Sub
+
     <Fact>
-    Public Sub MultiFileCopyCopiesTheTreeAndMultiRemoveDirEmptiesItKeepingFolders()
+    Public Sub GetFoldersListsTheSubfolderNamesFromIndexOne()
+        IO.Directory.CreateDirectory(msSource & "sub")
+        IO.File.WriteAllText(msSource & "LpVal.mdb", "v")
+        Dim sFolders() As String = Nothing
+
+        GetFolders(msSource, sFolders)
+
+        Assert.Equal({Nothing, "sub"}, sFolders)
+    End Sub
+
+    <Fact>
+    Public Sub MultiFileCopyReplacesTheTargetsFilesWithTheTreeAndMultiRemoveDirEmptiesItKeepingFolders()
         IO.Directory.CreateDirectory(msSource & "sub")
         IO.File.WriteAllText(msSource & "LpVal.mdb", "v")
         IO.File.WriteAllText(msSource & "sub\LpCri.mdb", "c")
 
         Using frmStep3 As New FormCombine3
-            Assert.Empty(Answering({}, Sub() frmStep3.MultiFileCopy(msSource & "*.*", msTarget, True)))
-            Assert.Equal("v", IO.File.ReadAllText(msTarget & "LpVal.mdb"))
-            Assert.Equal("c", IO.File.ReadAllText(msTarget & "sub\LpCri.mdb"))
+            For Each copy As Action In {Sub() frmStep3.MultiFileCopy(msSource & "*.*", msTarget, True), Sub() MultiFileCopy(msSource & "*.*", msTarget, True, False)}
+                IO.Directory.CreateDirectory(msTarget)
+                IO.File.WriteAllText(msTarget & "old.mdb", "o")
+                Assert.Empty(Answering({}, copy))
+                Assert.False(IO.File.Exists(msTarget & "old.mdb"))
+                Assert.Equal("v", IO.File.ReadAllText(msTarget & "LpVal.mdb"))
+                Assert.Equal("c", IO.File.ReadAllText(msTarget & "sub\LpCri.mdb"))
+            Next
 
             Assert.Empty(Answering({}, Sub() frmStep3.MultiRemoveDir(msTarget)))
             Assert.Empty(IO.Directory.GetFiles(msTarget, "*", IO.SearchOption.AllDirectories))
