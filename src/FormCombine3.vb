@@ -678,7 +678,7 @@ Public Class FormCombine3
 
             '_______________________________________________________
             '1. LP 代価データの一覧
-            Dim sTableArray(7) As String
+            Dim sTableArray(6) As String
             Dim i As Integer
             Dim sMemo As String
 

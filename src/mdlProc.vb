@@ -1457,7 +1457,7 @@ L0:
             iPos = InStr(sFName, ">") : If iPos <> 0 Then Mid(sFName, iPos, 1) = "＞"
             iPos = InStr(sFName, "|") : If iPos <> 0 Then Mid(sFName, iPos, 1) = "｜"
             iPos = InStr(sFName, "!") : If iPos <> 0 Then Mid(sFName, iPos, 1) = "！"
-            iPos = InStr(sFName, "$") : If iPos <> 0 Then Mid(sFName, iPos, 1) = "＆"
+            iPos = InStr(sFName, "$") : If iPos <> 0 Then Mid(sFName, iPos, 1) = "＄"
             iPos = InStr(sFName, "%") : If iPos <> 0 Then Mid(sFName, iPos, 1) = "％"
             iPos = InStr(sFName, "#") : If iPos <> 0 Then Mid(sFName, iPos, 1) = "＃"
             iPos = InStr(sFName, "'") : If iPos <> 0 Then Mid(sFName, iPos, 1) = "’"
