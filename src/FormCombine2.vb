@@ -109,8 +109,8 @@ Private Sub FormCombine2_Load(ByVal sender As Object, ByVal e As System.EventArg
     '県単価がなければ行を非表示にする
     If (IsExistCriPref() = False) Then
         For iRow = 1 To gridData.Rows.Count - 1
-            ' Only the first row with category value 9 is hidden.
-            If (ThatsNullInt(gridData.Item(iRow, 3)) = 9) Then
+            ' Only the first eCriPref row is hidden.
+            If (ThatsNullInt(gridData.Item(iRow, 3)) = genumGridData.eCriPref) Then
                 gridData.Rows(iRow).Visible = False
                 Exit For
             End If
@@ -160,8 +160,8 @@ Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.Eve
 End Sub
 
 ''' <summary>
-''' Column 3 holds each row's category value. When the edited row's value is 3, its source is copied
-''' to the eCriPackage row, and when it is 8, to the eValPackage row, so the two
+''' Column 3 holds each row's category value. When the edited row is eValPackage, its source is
+''' copied to the eCriPackage row, and when it is eCriPackage, to the eValPackage row, so the two
 ''' construction-package rows keep the same source.
 ''' </summary>
 Private Sub gridData_AfterEdit(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RowColEventArgs) Handles gridData.AfterEdit
@@ -173,15 +173,15 @@ Private Sub gridData_AfterEdit(ByVal sender As Object, ByVal e As C1.Win.C1FlexG
         If .Rows.Count() > 0 Then
             If .Row > 0 Then
                 Select Case CInt(.Item(.Row, 3))
-                    Case 3
+                    Case genumGridData.eValPackage
                         enumFixType = genumGridData.eCriPackage
-                    Case 8
+                    Case genumGridData.eCriPackage
                         enumFixType = genumGridData.eValPackage
                 End Select
 
                 If (enumFixType <> genumGridData.eFixed) Then
                     For intRow = .Rows.Fixed To .Rows.Count - 1
-                        If (CInt(.Item(intRow, 3)) = CInt(enumFixType)) Then .Item(intRow, 2) = .Item(.Row, 2)
+                        If (CInt(.Item(intRow, 3)) = enumFixType) Then .Item(intRow, 2) = .Item(.Row, 2)
                     Next
                 End If
             End If

@@ -75,53 +75,54 @@ Public Class FormCombine3
             For lRow = .Rows.Fixed To .Rows.Count - 1
                 ' The base set chosen in cboStandard was already copied whole, so grid rows for
                 ' that same code are skipped. Column 2 holds the standard code, which is also the
-                ' folder name under File\. Column 3 holds the kind number that selects the copy
-                ' routine below.
+                ' folder name under File\. Column 3 holds the row's genumGridData kind, which selects
+                ' the copy routine below.
                 If ThatsNull(.Item(lRow, 2)) <> sGaiStandardCode Then
                     sGaiPath = AddYenMark(gsAppPath & "File\" & _
                             ThatsNull(.Item(lRow, 2)))
 
                     Select Case CInt(.Item(lRow, 3))
-                        Case 1     ' 外部データベース
+                        Case genumGridData.eValStandard ' 外部データベース
                             Call CopyValStandard(sTargetPath, sGaiPath)
 
-                        Case 3 '施工パッケージ型'
+                        Case genumGridData.eValPackage '施工パッケージ型'
                             Call CopyValPackage(sTargetPath, sGaiPath)
 
-                        Case 2     ' 市場単価型データベース
+                        Case genumGridData.eValSijyo ' 市場単価型データベース
                             Call CopyValSijyo(sTargetPath, sGaiPath)
 
-                        Case 4     ' 単価 - 労務単価データベース
+                        Case genumGridData.eCriRoumu ' 単価 - 労務単価データベース
                             Call CopyCriRoumu(sTargetPath, sGaiPath)
                             bCri = True
 
-                        Case 5     ' 単価 - 資材単価データベース
+                        Case genumGridData.eCriSizai ' 単価 - 資材単価データベース
                             Call CopyCriSizai(sTargetPath, sGaiPath)
                             bCri = True
 
-                        Case 6     ' 単価 - 機械損料データベース
+                        Case genumGridData.eCriKikai ' 単価 - 機械損料データベース
                             Call CopyCriKikai(sTargetPath, sGaiPath)
                             bCri = True
 
-                        Case 7     ' 単価 - 市場単価データベース
+                        Case genumGridData.eCriSijyo ' 単価 - 市場単価データベース
                             Call CopyCriSijyo(sTargetPath, sGaiPath)
                             bCri = True
 
-                        Case 8     ' 単価 - 施工パッケージ
+                        Case genumGridData.eCriPackage ' 単価 - 施工パッケージ
                             Call CopyCriPackage(sTargetPath, sGaiPath)
 
-                        Case 9     ' 単価 - 県単価データベース
+                        Case genumGridData.eCriPref ' 単価 - 県単価データベース
                             Call CopyCriPref(sTargetPath, sGaiPath)
 
-                        Case 10    ' 経費データベース
+                        Case genumGridData.eExp ' 経費データベース
                             Call CopyExp(sTargetPath, sGaiPath)
                     End Select
                 End If
             Next lRow
         End With
 
-        ' bCri is set only for kinds 4 to 7, the sources that copy into Cri_Ind or Cri_IndKB.
-        ' Package (8) and prefecture (9) prices do not trigger renumbering.
+        ' bCri is set only for eCriRoumu to eCriSijyo, the sources that copy into Cri_Ind or
+        ' Cri_IndKB. Package (eCriPackage) and prefecture (eCriPref) prices do not trigger
+        ' renumbering.
         If bCri = True Then     ' 単価データがコンバインされた場合'
             Call FixedCriInd(sTargetPath)
         End If
@@ -1151,7 +1152,7 @@ Public Class FormCombine3
             clsDbT.ConnectionPath = sPath
             clsDbT.ConnectionOpen()
 
-            ' Cri_PackageStand is copied whole. Kind 8 does not set bCri, so no renumbering
+            ' Cri_PackageStand is copied whole. eCriPackage does not set bCri, so no renumbering
             ' follows.
             Call SetLabelText("単価データ　施工パッケージデータ")
             sTableName = "Cri_PackageStand"
@@ -1258,7 +1259,7 @@ Public Class FormCombine3
             clsDbT.ConnectionPath = sPath
             clsDbT.ConnectionOpen()
 
-            ' Expense tables are copied whole. The last kind-10 row in the grid is applied last.
+            ' Expense tables are copied whole. The last eExp row in the grid is applied last.
             Call SetLabelText("経費データ( 1 / 5 )")
             sTableName = "Exp_Ind"
             sCriterion = ""
