@@ -8,10 +8,10 @@ Public Class FormCombine2
 #End Region
 
 Private Sub FormCombine2_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-    Dim argcrRange As C1.Win.C1FlexGrid.CellRange
+    Dim crRange As C1.Win.C1FlexGrid.CellRange
     Dim strDirs() As String
     Dim n As Integer
-    Dim strAppName As String
+    Dim strSetName As String
     Dim objErr As System.Exception
     Dim iRow As Integer
 
@@ -40,8 +40,7 @@ Private Sub FormCombine2_Load(ByVal sender As Object, ByVal e As System.EventArg
         .Item(2, 3) = genumGridData.eValSijyo
         .Item(3, 1) = "施工パッケージ"
         .Item(3, 3) = genumGridData.eValPackage
-        argcrRange = .GetCellRange(1, 0, 3, 0)
-        .MergedRanges.Add(argcrRange)
+        .MergedRanges.Add(.GetCellRange(1, 0, 3, 0))
         ' OwnerDrawCell draws a separator line on rows marked this way, at the start of each
         ' group.
         .Rows(4).UserData = "DrawLine"
@@ -58,22 +57,20 @@ Private Sub FormCombine2_Load(ByVal sender As Object, ByVal e As System.EventArg
         .Item(8, 3) = genumGridData.eCriPackage
         .Item(9, 1) = "県単価"
         .Item(9, 3) = genumGridData.eCriPref
-        argcrRange = .GetCellRange(4, 0, 9, 0)
-        .MergedRanges.Add(argcrRange)
+        .MergedRanges.Add(.GetCellRange(4, 0, 9, 0))
         .Rows(10).UserData = "DrawLine"
         .Item(10, 0) = "経費データ"
         .Item(10, 3) = genumGridData.eExp
-        argcrRange = .GetCellRange(10, 0, 10, 1)
-        .MergedRanges.Add(argcrRange)
+        .MergedRanges.Add(.GetCellRange(10, 0, 10, 1))
 
         ' Source cells with this style stay set to the base dataset, because RowColChange blocks
         ' editing them.
         .Styles.Add("NotEnabledCell", .Styles.Normal)
         .Styles("NotEnabledCell").BackColor = System.Drawing.SystemColors.ButtonFace
-        argcrRange = .GetCellRange(1, 2)
-        argcrRange.Style = .Styles("NotEnabledCell")
-        argcrRange = .GetCellRange(6, 2)
-        argcrRange.Style = .Styles("NotEnabledCell")
+        crRange = .GetCellRange(1, 2)
+        crRange.Style = .Styles("NotEnabledCell")
+        crRange = .GetCellRange(6, 2)
+        crRange.Style = .Styles("NotEnabledCell")
 
         .AutoSizeCol(0)
         .AutoSizeCol(1)
@@ -88,9 +85,9 @@ Private Sub FormCombine2_Load(ByVal sender As Object, ByVal e As System.EventArg
         For n = 0 To strDirs.GetUpperBound(0)
             If ThatsNull(strDirs(n)).Length() > 0 Then
                 If strDirs(n).IndexOf("\") > -1 Then
-                    strAppName = GetFileName(strDirs(n))
-                    cboStandard.Items.Add(strAppName)
-                    msComboList = msComboList & "|" & strAppName
+                    strSetName = GetFileName(strDirs(n))
+                    cboStandard.Items.Add(strSetName)
+                    msComboList = msComboList & "|" & strSetName
                 End If
             End If
         Next n
