@@ -22,7 +22,6 @@ Public Class FormCombine3
                 BoundsSpecified.X Or BoundsSpecified.Y)
         frmCombine2.SetBounds(Me.Left, Me.Top, 0, 0, _
                 BoundsSpecified.X Or BoundsSpecified.Y)
-        Return
 
     End Sub
 
@@ -35,7 +34,6 @@ Public Class FormCombine3
         ' CombineData.
         frmCombine2.Show()
         Me.Visible = False
-        Return
 
     End Sub
 
@@ -157,9 +155,9 @@ Public Class FormCombine3
         Dim sSourceDir As String
         Dim sSourceNm As String
 
-        Dim sSD() As String
-        Dim sDist() As String
-        Dim sD As String
+        Dim sSubMoto() As String
+        Dim sSubSaki() As String
+        Dim sDirName As String
 
         ' sSakiFileFullDir must end with a path separator, because file names are appended to it
         ' directly.
@@ -173,8 +171,8 @@ Public Class FormCombine3
                 System.IO.Path.GetDirectoryName(sMotoFileFullName))
         sSourceNm = GetFileName(sMotoFileFullName)
 
-        ReDim sSD(0)
-        ReDim sDist(0)
+        ReDim sSubMoto(0)
+        ReDim sSubSaki(0)
         n = 0
         ' //////////////////////コピー予定地のファイル全削除
         Dim sFileName As String
@@ -211,32 +209,32 @@ Public Class FormCombine3
             ds = System.IO.Directory.GetDirectories( _
                     sSourceDir)
             For j = 0 To ds.GetUpperBound(0)
-                sD = GetFileName(ds(j))
+                sDirName = GetFileName(ds(j))
                 If Not System.IO.Directory.Exists( _
                         sSakiFileFullDir & ds(j)) Then
                     ' Each subfolder gets the same pattern and a destination of the same name
                     ' under the target. The copy then recurses with bSubDir unchanged.
-                    sSD(n) = sSourceDir & AddYenMark(sD) & sSourceNm
-                    sDist(n) = sSakiFileFullDir & AddYenMark(sD)
+                    sSubMoto(n) = sSourceDir & AddYenMark(sDirName) & sSourceNm
+                    sSubSaki(n) = sSakiFileFullDir & AddYenMark(sDirName)
                     ' The arrays are always one slot longer than the number of entries, and that
                     ' last slot stays empty. This is why the loop below stops at UBound - 1.
-                    ReDim Preserve sSD(n + 1)
-                    ReDim Preserve sDist(n + 1)
+                    ReDim Preserve sSubMoto(n + 1)
+                    ReDim Preserve sSubSaki(n + 1)
                     n = n + 1
                 End If
             Next
             ReDim ds(0)
 
             ' With no subfolders, UBound is 0 and the loop body never runs.
-            For i = 0 To UBound(sSD) - 1
+            For i = 0 To UBound(sSubMoto) - 1
 
-                Call MultiFileCopy(sSD(i), sDist(i), bSubDir)
+                Call MultiFileCopy(sSubMoto(i), sSubSaki(i), bSubDir)
 
             Next
         End If
 
-        ReDim sSD(0)
-        ReDim sDist(0)
+        ReDim sSubMoto(0)
+        ReDim sSubSaki(0)
 
         If Err.Number <> 0 Then
             MsgBox(Err.Description, , "エラーメッセージ")
@@ -342,7 +340,6 @@ Public Class FormCombine3
     Private Sub CopyValStandard( _
                 ByVal sTargetPath As String, _
                 ByVal sSourcePath As String)
-        Dim sTableName As String
         Dim sCriterion As String
         Dim sSort As String
         Dim sPath As String
@@ -373,8 +370,7 @@ Public Class FormCombine3
             '1. LP 代価データの一覧
             Dim sTableArray(147) As String
             Dim i As Integer
-            Dim sMemo As String
-
+    
             sTableArray(0) = "AutoSave"
             sTableArray(1) = "AutoSaves"
             sTableArray(2) = "Book"
@@ -596,8 +592,7 @@ Public Class FormCombine3
             '1. LP 代価データの一覧
             Dim sTableArray(2) As String
             Dim i As Integer
-            Dim sMemo As String
-
+    
             ' The Val190 tables are not in CopyValStandard's list, so they come only through this
             ' kind.
             sTableArray(0) = "Val190"
@@ -656,7 +651,6 @@ Public Class FormCombine3
     Private Sub CopyValPackage( _
                 ByVal sTargetPath As String, _
                 ByVal sSourcePath As String)
-        Dim sTableName As String
         Dim sCriterion As String
         Dim sSort As String
         Dim sPath As String
@@ -681,8 +675,7 @@ Public Class FormCombine3
             '1. LP 代価データの一覧
             Dim sTableArray(6) As String
             Dim i As Integer
-            Dim sMemo As String
-
+    
             ' Val770 and Val870 are also in CopyValStandard's list, so both kinds write those
             ' tables in the target.
             sTableArray(0) = "Special_Package"
@@ -751,19 +744,17 @@ Public Class FormCombine3
             clsDbT.ConnectionPath = sPath
             clsDbT.ConnectionOpen()
 
-            Dim c1S As String
-            Dim c1T As String
+            Dim sCodeFilter As String
+            Dim sStrtCodeFilter As String
             ' Labour prices are every code starting with 81. Cri is filtered on Code, Cri_Ind on
             ' StrtCode, and both relation tables on CodeS.
-            c1S = "MID(Code, 1, 2) = '81'"
-            c1T = Replace(c1S, "Code", "StrtCode")
-            Dim c2S As String
-            Dim c2T As String
-            c2S = "MID(Code, 1, 2) = '81'"
-            c2T = Replace(c2S, "Code", "CodeS")
+            sCodeFilter = "MID(Code, 1, 2) = '81'"
+            sStrtCodeFilter = Replace(sCodeFilter, "Code", "StrtCode")
+            Dim sCodeSFilter As String
+            sCodeSFilter = Replace(sCodeFilter, "Code", "CodeS")
 
             Call SetLabelText("単価データ　労務単価データ( 1 / 5 )")
-            sCriterion = c1S
+            sCriterion = sCodeFilter
             sTableName = "Cri"
             sSort = ""
             Call CopyTable(clsDbS, clsDbT, sTableName, _
@@ -780,21 +771,21 @@ Public Class FormCombine3
             Call SetLabelText("単価データ　労務単価データ( 3 / 5 )")
             sTableName = "Cri_Ind"
             Call CopyTableCriInd(clsDbS, clsDbT, sTableName, _
-                    c1T)
+                    sStrtCodeFilter)
 
             Call SetLabelText("単価データ　労務単価データ( 4 / 5 )")
             sTableName = "Cri_IndRelation"
             sCriterion = ""
             sSort = ""
             Call CopyTable(clsDbS, clsDbT, sTableName, _
-                   c2T, sSort)
+                   sCodeSFilter, sSort)
 
             Call SetLabelText("単価データ　労務単価データ( 5 / 5 )")
             sTableName = "Cri_Relation"
             sCriterion = ""
             sSort = ""
             Call CopyTable(clsDbS, clsDbT, sTableName, _
-                    c2T, sSort)
+                    sCodeSFilter, sSort)
 
             clsDbT.ConnectionClose()
             clsDbT.ConnectionDispose()
@@ -836,45 +827,40 @@ Public Class FormCombine3
             clsDbT.ConnectionPath = sPath
             clsDbT.ConnectionOpen()
 
-            Dim c1S As String
-            Dim c1T As String
+            Dim sCodeFilter As String
+            Dim sStrtCodeFilter As String
             ' Material prices are every code whose first four characters are 0001 up to but not
             ' including 8100, or start with 85 or 87, or lie from 8900 up to but not including
             ' 9600. The comparisons are on strings, so '8099' passes and '8100' does not. The
             ' ranges do not overlap those used by CopyCriRoumu (81), CopyCriKikai (82-84, 86, 88)
             ' or CopyCriSijyo (96). This lets each source contribute only its own codes.
-            c1S = "(MID(Code, 1, 4)>='0001' And MID(Code, 1, 4)<'8100') OR " & _
+            sCodeFilter = "(MID(Code, 1, 4)>='0001' And MID(Code, 1, 4)<'8100') OR " & _
                     "MID(Code, 1, 2) = '85' OR " & _
                     "MID(Code, 1, 2) = '87' OR " & _
                     "(MID(Code, 1,4)>='8900' And MID(Code, 1,4)<'9600')"
             ' The same filter is reused on other tables by renaming the column. Cri_Ind and
             ' Cri_IndKB key on StrtCode, and the relation tables key on CodeS. Replace swaps every
             ' "Code" in the string.
-            c1T = Replace(c1S, "Code", "StrtCode")
-            Dim c2S As String
-            Dim c2T As String
-            c2S = "(MID(Code, 1, 4)>='0001' And MID(Code, 1, 4)<'8100') OR " & _
-                    "MID(Code, 1, 2) = '85' OR " & _
-                    "MID(Code, 1, 2) = '87' OR " & _
-                    "(MID(Code, 1,4)>='8900' And MID(Code, 1,4)<'9600')"
-            c2T = Replace(c2S, "Code", "CodeS")
+            sStrtCodeFilter = Replace(sCodeFilter, "Code", "StrtCode")
+            Dim sCodeSFilter As String
+            sCodeSFilter = Replace(sCodeFilter, "Code", "CodeS")
 
             Call SetLabelText("単価データ　資材単価データ( 1 / 11 )")
-            sCriterion = c1S
+            sCriterion = sCodeFilter
             sTableName = "Cri"
             sSort = ""
             Call CopyTable(clsDbS, clsDbT, sTableName, _
                   sCriterion, sSort)
 
             Call SetLabelText("単価データ　資材単価データ( 2 / 11 )")
-            sCriterion = c1S
+            sCriterion = sCodeFilter
             sTableName = "Cri_KB"
             sSort = ""
             Call CopyTable(clsDbS, clsDbT, sTableName, _
                     sCriterion, sSort)
 
             Call SetLabelText("単価データ　資材単価データ( 3 / 11 )")
-            sCriterion = c1S
+            sCriterion = sCodeFilter
             sTableName = "Cri_Memo"
             sSort = ""
             Call CopyTable(clsDbS, clsDbT, sTableName, _
@@ -910,23 +896,23 @@ Public Class FormCombine3
 
             Call SetLabelText("単価データ　資材単価データ( 8 / 11 )")
             sTableName = "Cri_Ind"
-            Call CopyTableCriInd(clsDbS, clsDbT, sTableName, c1T)
+            Call CopyTableCriInd(clsDbS, clsDbT, sTableName, sStrtCodeFilter)
             Call SetLabelText("単価データ　資材単価データ( 9 / 11 )")
             sTableName = "Cri_IndKB"
-            Call CopyTableCriInd(clsDbS, clsDbT, sTableName, c1T)
+            Call CopyTableCriInd(clsDbS, clsDbT, sTableName, sStrtCodeFilter)
 
             Call SetLabelText("単価データ　資材単価データ( 10 / 11 )")
             sCriterion = ""
             sTableName = "Cri_IndRelation"
             sSort = ""
             Call CopyTable(clsDbS, clsDbT, sTableName, _
-                    c2T, sSort)
+                    sCodeSFilter, sSort)
             Call SetLabelText("単価データ　資材単価データ( 11 / 11 )")
             sCriterion = ""
             sTableName = "Cri_Relation"
             sSort = ""
             Call CopyTable(clsDbS, clsDbT, sTableName, _
-                    c2T, sSort)
+                    sCodeSFilter, sSort)
 
             clsDbT.ConnectionClose()
             clsDbT.ConnectionDispose()
@@ -968,24 +954,20 @@ Public Class FormCombine3
             clsDbT.ConnectionPath = sPath
             clsDbT.ConnectionOpen()
 
-            Dim c1S As String
-            Dim c1T As String
+            Dim sCodeFilter As String
+            Dim sStrtCodeFilter As String
             ' Machine costs are codes 8200 up to but not including 8500, plus those starting with
             ' 86 or 88.
-            c1S = "(MID(Code, 1, 4)>='8200' And MID(Code, 1, 4)<'8500') OR " & _
+            sCodeFilter = "(MID(Code, 1, 4)>='8200' And MID(Code, 1, 4)<'8500') OR " & _
                     "MID(Code, 1, 2) = '86' OR " & _
                     "MID(Code, 1, 2) = '88'"
-            c1T = Replace(c1S, "Code", "StrtCode")
-            Dim c2S As String
-            Dim c2T As String
-            c2S = "(MID(Code, 1, 4)>='8200' And MID(Code, 1, 4)<'8500') OR " & _
-                    "MID(Code, 1, 2) = '86' OR " & _
-                    "MID(Code, 1, 2) = '88'"
-            c2T = Replace(c2S, "Code", "CodeS")
+            sStrtCodeFilter = Replace(sCodeFilter, "Code", "StrtCode")
+            Dim sCodeSFilter As String
+            sCodeSFilter = Replace(sCodeFilter, "Code", "CodeS")
 
 
             Call SetLabelText("単価データ　機械損料データ( 1 / 6 )")
-            sCriterion = c1S
+            sCriterion = sCodeFilter
             sTableName = "Cri"
             sSort = ""
             Call CopyTable(clsDbS, clsDbT, sTableName, _
@@ -1000,21 +982,21 @@ Public Class FormCombine3
 
             Call SetLabelText("単価データ　機械損料データ( 3 / 6 )")
             sTableName = "Cri_Ind"
-            Call CopyTableCriInd(clsDbS, clsDbT, sTableName, c1T)
+            Call CopyTableCriInd(clsDbS, clsDbT, sTableName, sStrtCodeFilter)
 
             Call SetLabelText("単価データ　機械損料データ( 4 / 6 )")
             sTableName = "Cri_IndRelation"
             sCriterion = ""
             sSort = ""
             Call CopyTable(clsDbS, clsDbT, sTableName, _
-                     c2T, sSort)
+                     sCodeSFilter, sSort)
 
             Call SetLabelText("単価データ　機械損料データ( 5 / 6 )")
             sCriterion = ""
             sTableName = "Cri_Relation"
             sSort = ""
             Call CopyTable(clsDbS, clsDbT, sTableName, _
-                    c2T, sSort)
+                    sCodeSFilter, sSort)
 
             ' AutoSave in LpCri.mdb comes from the machine-cost source, without a filter.
             Call SetLabelText("単価データ　機械損料データ( 6 / 6 )")
@@ -1064,20 +1046,18 @@ Public Class FormCombine3
             clsDbT.ConnectionPath = sPath
             clsDbT.ConnectionOpen()
 
-            Dim c1S As String
-            Dim c1T As String
+            Dim sCodeFilter As String
+            Dim sStrtCodeFilter As String
             ' Market prices are every code starting with 96. That is the same block FixedCriInd
             ' later moves behind the material range.
-            c1S = "MID(Code, 1, 2) = '96'"
-            c1T = Replace(c1S, "Code", "StrtCode")
-            Dim c2S As String
-            Dim c2T As String
-            c2S = "MID(Code, 1, 2) = '96'"
-            c2T = Replace(c2S, "Code", "CodeS")
+            sCodeFilter = "MID(Code, 1, 2) = '96'"
+            sStrtCodeFilter = Replace(sCodeFilter, "Code", "StrtCode")
+            Dim sCodeSFilter As String
+            sCodeSFilter = Replace(sCodeFilter, "Code", "CodeS")
 
 
             Call SetLabelText("単価データ　市場単価データ( 1 / 6 )")
-            sCriterion = c1S
+            sCriterion = sCodeFilter
             sTableName = "Cri"
             sSort = ""
             Call CopyTable(clsDbS, clsDbT, sTableName, _
@@ -1085,32 +1065,32 @@ Public Class FormCombine3
 
             Call SetLabelText("単価データ　市場単価データ( 2 / 6 )")
             sTableName = "Cri_KB"
-            sCriterion = c1S
+            sCriterion = sCodeFilter
             sSort = ""
             Call CopyTable(clsDbS, clsDbT, sTableName, _
                     sCriterion, sSort)
 
             Call SetLabelText("単価データ　市場単価データ( 3 / 6 )")
             sTableName = "Cri_Ind"
-            Call CopyTableCriInd(clsDbS, clsDbT, sTableName, c1T)
+            Call CopyTableCriInd(clsDbS, clsDbT, sTableName, sStrtCodeFilter)
 
             Call SetLabelText("単価データ　市場単価データ( 4 / 6 )")
             sTableName = "Cri_IndKB"
-            Call CopyTableCriInd(clsDbS, clsDbT, sTableName, c1T)
+            Call CopyTableCriInd(clsDbS, clsDbT, sTableName, sStrtCodeFilter)
 
             Call SetLabelText("単価データ　市場単価データ( 5 / 6 )")
             sTableName = "Cri_IndRelation"
             sCriterion = ""
             sSort = ""
             Call CopyTable(clsDbS, clsDbT, sTableName, _
-                     c2T, sSort)
+                     sCodeSFilter, sSort)
 
             Call SetLabelText("単価データ　市場単価データ( 6 / 6 )")
             sTableName = "Cri_Relation"
             sCriterion = ""
             sSort = ""
             Call CopyTable(clsDbS, clsDbT, sTableName, _
-                     c2T, sSort)
+                     sCodeSFilter, sSort)
 
             clsDbT.ConnectionClose()
             clsDbT.ConnectionDispose()
@@ -1382,12 +1362,12 @@ Public Class FormCombine3
                     sCriTableName = "Cri_IndKB"
                 End If
 
-                Dim lMinID81to94 As Integer
+                Dim lMinIDSizai As Integer
                 Dim lMinID96 As Integer
                 Dim lMaxId As Integer
-                Dim lBetweeSab As Integer
+                Dim lIDShift As Integer
 
-                lMinID81to94 = clsDb.ExecuteScalarInteger( _
+                lMinIDSizai = clsDb.ExecuteScalarInteger( _
                         "SELECT MIN([ID]) FROM " & sCriTableName & _
                         " WHERE (MID(StrtCode, 1, 4)>='0001' And MID(StrtCode, 1, 4)<'8100') OR " & _
                                 "MID(StrtCode, 1, 2) = '85' OR " & _
@@ -1402,10 +1382,10 @@ Public Class FormCombine3
                 lMaxId = clsDb.ExecuteScalarInteger( _
                         "SELECT MAX([ID]) FROM " & sCriTableName & _
                                 ";")
-                ' The filter for lMinID81to94 is the same code range that CopyCriSizai copies.
+                ' The filter for lMinIDSizai is the same code range that CopyCriSizai copies.
                 ' When material rows start at a higher ID than the 96 rows, the 96 rows must be
                 ' moved behind them before renumbering.
-                If lMinID81to94 > lMinID96 Then
+                If lMinIDSizai > lMinID96 Then
 
                     lMaxId = clsDb.ExecuteScalarInteger( _
                         "SELECT MAX([ID]) FROM " & sCriTableName & _
@@ -1417,10 +1397,10 @@ Public Class FormCombine3
                     ' 20001 give (3 - 2 + 1) * 10000 = 20000, so 20001 becomes 40001, above 35012.
                     ' The shift is a whole multiple of 10000, so each row keeps its position
                     ' inside its 10000 block.
-                    lBetweeSab = (CInt(Int(lMaxId * 0.0001)) - CInt(Int(lMinID96 * 0.0001)) + 1) * 10000
+                    lIDShift = (CInt(Int(lMaxId * 0.0001)) - CInt(Int(lMinID96 * 0.0001)) + 1) * 10000
                     clsDb.Execute( _
                             "UPDATE " & sCriTableName & _
-                            " SET [ID]=[ID]+" & lBetweeSab & _
+                            " SET [ID]=[ID]+" & lIDShift & _
                             " WHERE MID(StrtCode, 1, 2) = '96';")
                 End If
 
@@ -1435,10 +1415,10 @@ Public Class FormCombine3
                 ' to 9900000000, which moves them behind everything else, including a 96 block
                 ' moved above. Both shifts must run before the ORDER BY [ID] read below, because
                 ' that sort order fixes the final numbering.
-                lBetweeSab = (CInt(Int(lMaxId * 0.0001)) - CInt(Int(lStartID * 0.0001)) + 1) * 10000
+                lIDShift = (CInt(Int(lMaxId * 0.0001)) - CInt(Int(lStartID * 0.0001)) + 1) * 10000
                 clsDb.Execute( _
                         "UPDATE " & sCriTableName & _
-                        " SET [ID]=[ID]+" & lBetweeSab & _
+                        " SET [ID]=[ID]+" & lIDShift & _
                         " WHERE StrtCode>='9850000000' AND EndCode<='9900000000';")
 
 
