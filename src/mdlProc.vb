@@ -462,15 +462,12 @@ L0:
     '''' <param name="clsDbTarget">データ用テーブル作成先</param>
     '''' <param name="sTableName">テーブル名</param>
     Friend Sub MakeTableAndCopy(ByRef clsDbSource As ClassHandleDatabase, ByRef clsDbTarget As ClassHandleDatabase, ByVal sTableName As String)
-        Dim sTemp As String = ""
-        Dim sTemp2 As String = ""
-
         On Error Resume Next
 
         ' The structure is cloned first, then every row is copied. The empty where and key strings
         ' make CopyTable clear the whole target table before inserting.
         gclsHandleDao.CloneTable(clsDbSource.ConnectionPath, clsDbTarget.ConnectionPath, sTableName, sTableName)
-        CopyTable(clsDbSource, clsDbTarget, sTableName, sTemp, sTemp2)
+        CopyTable(clsDbSource, clsDbTarget, sTableName, "", "")
         If Err.Number <> 0 Then Err.Clear()
     End Sub
 
@@ -482,12 +479,10 @@ L0:
     '''' <param name="sSourceTableName">ソーステーブル名</param>
     '''' <param name="sTargetTableName">ディスティネーションテーブル名</param>
     Friend Sub MakeTableAndCopy2(ByRef clsDbSource As ClassHandleDatabase, ByRef clsDbTarget As ClassHandleDatabase, ByVal sSourceTableName As String, ByVal sTargetTableName As String)
-        Dim sTemp As String = ""
-        Dim sTemp2 As String = ""
         On Error Resume Next
         gclsHandleDao.CloneTable(clsDbSource.ConnectionPath, clsDbTarget.ConnectionPath, sSourceTableName, sTargetTableName)
         ' The "Source,Target" form tells CopyTable to read one table name and write another.
-        CopyTable(clsDbSource, clsDbTarget, sSourceTableName + "," + sTargetTableName, sTemp, sTemp2)
+        CopyTable(clsDbSource, clsDbTarget, sSourceTableName + "," + sTargetTableName, "", "")
         If Err.Number <> 0 Then Err.Clear()
     End Sub
 
@@ -591,7 +586,7 @@ L1:
     '''' <param name="sWhere">Where文</param>
     Friend Sub CopyTableCriInd(ByRef clsDbSource As ClassHandleDatabase, ByRef clsDbTarget As ClassHandleDatabase, ByRef sTable As String, ByRef sWhere As String)
         Dim iCount As Integer
-        Dim kk As Integer
+        Dim iIDShift As Integer
         Dim iidOffset As Integer
         Dim iidFirst As Integer
         Dim sFieldLists(1) As String
@@ -607,10 +602,10 @@ L1:
             If UCase(Left(sWhere, 6)) <> "WHERE " Then sWhere = "WHERE " + sWhere
         End If
 
-        Dim ziw As Integer
-        Using da3 As DataTable = clsDbTarget.DataTable("SELECT * FROM LinkHikitugi;")
-            For ziw = 0 To da3.Columns.Count - 1
-                sFieldListZ = sFieldListZ + ",[" + da3.Columns(ziw).Caption + "]"
+        Dim ii As Integer
+        Using dtLink As DataTable = clsDbTarget.DataTable("SELECT * FROM LinkHikitugi;")
+            For ii = 0 To dtLink.Columns.Count - 1
+                sFieldListZ = sFieldListZ + ",[" + dtLink.Columns(ii).Caption + "]"
             Next
         End Using
         sFieldListZ = sFieldListZ.Substring(1, sFieldListZ.Length - 1)
@@ -638,15 +633,15 @@ L1:
             iidOffset = clsDbTarget.ExecuteScalarInteger("SELECT MIN([ID]) FROM [LinkHikitugi] " + sWhere + ";")
             iidOffset = Int(iidOffset * 0.0001) * 10000
             ' Rebases the copied IDs into a fresh block of 10000 above the target's highest block.
-            ' Example: target MAX(ID) 23456 gives 20000, link MIN(ID) 10005 gives 10000, so kk =
-            ' 20000 - 10000 + 10000 = 20000 and source ID 10005 is inserted as 30005.
-            kk = iidFirst - iidOffset + 10000
+            ' Example: target MAX(ID) 23456 gives 20000, link MIN(ID) 10005 gives 10000, so
+            ' iIDShift = 20000 - 10000 + 10000 = 20000 and source ID 10005 is inserted as 30005.
+            iIDShift = iidFirst - iidOffset + 10000
 
-            If kk <> 0 Then
+            If iIDShift <> 0 Then
                 ' The text "LinkHikitugi.[ID]" exists only because GetFieldList is given
                 ' "LinkHikitugi" as the table prefix. If that prefix or the bracket style changes,
                 ' this Replace silently does nothing.
-                sFieldLists(1) = Replace(sFieldLists(1), "LinkHikitugi.[ID]", "LinkHikitugi.[ID]+" + kk.ToString)
+                sFieldLists(1) = Replace(sFieldLists(1), "LinkHikitugi.[ID]", "LinkHikitugi.[ID]+" + iIDShift.ToString)
             End If
 
             If sFieldLists(0) = "*" Then
@@ -808,31 +803,31 @@ L0:
         'フィールドシェアを抜き出す
         '.! 前であればなにもしない
         '   無い場合sTableをシェア
-        Dim sIW As String
+        Dim sWork As String
         Dim ii As Integer
-        Dim zz As Integer
+        Dim iPos As Integer
 
 
         On Error GoTo L0
 
-        sIW = sWhere
+        sWork = sWhere
 
         ' sKey は データの項目と一致している事が前提となっている
         Dim sKeys() As String = Split(sKey, ",")
         For ii = 0 To UBound(sKeys) Step 1
-            zz = InStr(sIW, sKeys(ii))
-            While zz > 0
-                Select Case Mid(sIW, zz - 1, 1)
+            iPos = InStr(sWork, sKeys(ii))
+            While iPos > 0
+                Select Case Mid(sWork, iPos - 1, 1)
                     Case "."
                     Case "!"
                     Case Else
-                        sIW = Left(sIW, zz - 1) & sTable & "." & Right(sIW, Len(sIW) - zz + 1)
-                        zz = zz + Len(sTable & ".")
+                        sWork = Left(sWork, iPos - 1) & sTable & "." & Right(sWork, Len(sWork) - iPos + 1)
+                        iPos = iPos + Len(sTable & ".")
                 End Select
-                zz = InStr(zz + 1, sIW, sKeys(ii))
+                iPos = InStr(iPos + 1, sWork, sKeys(ii))
             End While
         Next ii
-        Return sIW
+        Return sWork
 ' On any error the WHERE text is returned unchanged.
 L0:
         MS_WhereNormalize = sWhere
@@ -1134,8 +1129,8 @@ L0:
         ' one-element array.
         ReDim sFolders(0)
         Dim sFolder As [String]
-        Dim sFolderss() As [String] = System.IO.Directory.GetDirectories(sCheckPath)
-        For Each sFolder In sFolderss
+        Dim sDirs() As [String] = System.IO.Directory.GetDirectories(sCheckPath)
+        For Each sFolder In sDirs
             If sFolder <> "." And sFolder <> ".." Then
                 If System.IO.Directory.Exists(sFolder) Then
                     i = i + 1
@@ -1144,7 +1139,7 @@ L0:
                 End If
             End If
         Next
-        sFolderss = Nothing
+        sDirs = Nothing
         If Err.Number <> 0 Then Err.Clear()
     End Sub
 
