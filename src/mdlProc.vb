@@ -359,20 +359,20 @@ Module mdlProc
     End Sub
 
     ''' <summary>
-    ''' Replaces every occurrence of s2 in s1 with s3. For example, ("a$(X)b", "$(X)", "C") gives
-    ''' "aCb".
+    ''' Replaces every occurrence of sFind in sText with sReplacement. For example, ("a$(X)b",
+    ''' "$(X)", "C") gives "aCb".
     ''' </summary>
-    Friend Function GS_Tikan(ByRef s1 As String, ByRef s2 As String, ByRef s3 As String) As String
+    Friend Function GS_Tikan(ByRef sText As String, ByRef sFind As String, ByRef sReplacement As String) As String
         Dim iPos As Integer
         Dim sLeft As String
-        Dim sWork As String = s1
+        Dim sWork As String = sText
         iPos = 1
-        iPos = InStr(iPos, s1, s2)
+        iPos = InStr(iPos, sText, sFind)
         While iPos <> 0
             sLeft = Left(sWork, iPos - 1)
-            Dim sRight As String = Right(sWork, Len(sWork) - iPos - Len(s2) + 1)
-            sWork = sLeft + s3 + sRight
-            iPos = InStr(iPos, sWork, s2)
+            Dim sRight As String = Right(sWork, Len(sWork) - iPos - Len(sFind) + 1)
+            sWork = sLeft + sReplacement + sRight
+            iPos = InStr(iPos, sWork, sFind)
         End While
         Return sWork
     End Function
