@@ -370,7 +370,7 @@ Public Class FormCombine3
             '1. LP 代価データの一覧
             Dim sTableArray(147) As String
             Dim i As Integer
-    
+
             sTableArray(0) = "AutoSave"
             sTableArray(1) = "AutoSaves"
             sTableArray(2) = "Book"
@@ -592,7 +592,7 @@ Public Class FormCombine3
             '1. LP 代価データの一覧
             Dim sTableArray(2) As String
             Dim i As Integer
-    
+
             ' The Val190 tables are not in CopyValStandard's list, so they come only through this
             ' kind.
             sTableArray(0) = "Val190"
@@ -675,7 +675,7 @@ Public Class FormCombine3
             '1. LP 代価データの一覧
             Dim sTableArray(6) As String
             Dim i As Integer
-    
+
             ' Val770 and Val870 are also in CopyValStandard's list, so both kinds write those
             ' tables in the target.
             sTableArray(0) = "Special_Package"
