@@ -73,8 +73,8 @@ Public Class FormCombine3
             For lRow = .Rows.Fixed To .Rows.Count - 1
                 ' The base set chosen in cboStandard was already copied whole, so grid rows for
                 ' that same code are skipped. Column 2 holds the standard code, which is also the
-                ' folder name under File\. Column 3 holds the row's genumGridData kind, which selects
-                ' the copy routine below.
+                ' folder name under File\. Column 3 holds the row's genumGridData kind, which
+                ' selects the copy routine below.
                 If ThatsNull(.Item(lRow, 2)) <> sGaiStandardCode Then
                     sGaiPath = AddYenMark(gsAppPath & "File\" & _
                             ThatsNull(.Item(lRow, 2)))
